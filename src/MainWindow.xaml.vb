@@ -176,8 +176,17 @@ Class MainWindow
       Try
          Dim HelpName As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "NotInDb.chm")
          If IO.File.Exists(HelpName) Then
-            Diagnostics.Process.Start(HelpName)
+            Process.Start(HelpName)
          End If
+      Catch ex As Exception
+         clsError.ShowError(ex)
+      End Try
+   End Sub
+
+   Private Sub mnuSettings_Click(sender As Object, e As RoutedEventArgs) Handles mnuSettings.Click
+      Try
+         Dim SettingsWindow As New winJolieSettings With {.Owner = Me}
+         If SettingsWindow.ShowDialog() = True Then clsSettings.Save()
       Catch ex As Exception
          clsError.ShowError(ex)
       End Try
