@@ -41,8 +41,9 @@ Public Class ProData
             Titles.Add(New TitleID With {.Title = Prof.Title, .ID = Prof.ID})
             ' Progress is reported only when the percentage changes, so large exports do not flood
             ' the caller.
-            If (Index + 1) * 100 \ DVDs.Count <> Percent Then
-                Percent = (Index + 1) * 100 \ DVDs.Count
+            Dim Done As Integer = (Index + 1) * 100 \ DVDs.Count
+            If Done <> Percent Then
+                Percent = Done
                 ReportProgress(Percent)
             End If
         Next
