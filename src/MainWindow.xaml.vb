@@ -48,7 +48,13 @@ Class MainWindow
    Private Sub objData_RunWorkedCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
       m_Dict = m_objData.ProfilerDictionary
       m_List = m_objData.TitleList
-      If e.Cancelled = True Then
+      If e.Error IsNot Nothing Then
+         ' An export that cannot be read starts no check.
+         mnuShowProcessing.Header = "Loading failed!"
+         mnuMain.IsEnabled = True
+         clsError.ShowError(e.Error)
+         Return
+      ElseIf e.Cancelled = True Then
          mnuShowProcessing.Header = "Aborted!"
       Else
          mnuShowProcessing.Header = $"{m_Dict.Count} profiles loaded."
@@ -153,13 +159,15 @@ Class MainWindow
             SB.AppendLine(CType(LBI.Tag, String))
          Next
          Dim Settings = Registry.CurrentUser.OpenSubKey("Software\Invelos Software\DVD Profiler")
-         Dim Temp = Settings.GetValue("PathFlagSets")
+         Dim Temp = Settings?.GetValue("PathFlagSets")
+         Settings?.Close()
 
          Dim SFD As New SaveFileDialog
          SFD.DefaultExt = ".lst"
          SFD.FileName = m_cNotInDbFile
          SFD.Filter = "Flag sets (*.lst)|*.lst"
-         ' The dialog opens in the flag-set folder stored in DVD Profiler's registry settings.
+         ' The dialog opens in the flag-set folder stored in DVD Profiler's registry settings, when
+         ' DVD Profiler has stored one.
          SFD.InitialDirectory = CType(Temp, String)
          SFD.Title = "Save flag set"
          If SFD.ShowDialog = True Then
@@ -209,6 +217,8 @@ Class MainWindow
          Me.lbNoContrib.Items.Clear()
          m_Started = Now
          Me.mnuFlag.IsEnabled = False
+         ' Open stays disabled until the check ends, so only one check runs at a time.
+         Me.mnuOpen.IsEnabled = False
          m_AbortFlag = False
          Me.mnuAbort.IsEnabled = True
          CheckAllNotes()
@@ -267,6 +277,8 @@ Class MainWindow
          m_FlagsSaved = If(Me.lbNoContrib.Items.Count = 0, True, False)
       Catch ex As Exception
          clsError.ShowError(ex)
+      Finally
+         Me.mnuOpen.IsEnabled = True
       End Try
    End Sub
    Public Async Function GetContribNotes(pid As String) As Task(Of String)
@@ -275,8 +287,9 @@ Class MainWindow
          Dim Results As String = Await m_client.GetStringAsync(URL)
          Return Results
       Catch ex As Exception
+         ' A failed lookup has been shown; the check goes on and the profile is not listed.
          clsError.ShowError(ex)
-         Return Nothing
+         Return String.Empty
       End Try
    End Function
 End Class
