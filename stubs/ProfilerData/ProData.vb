@@ -14,7 +14,7 @@ Public Class ProData
     End Structure
 
     ''' <summary>
-    ''' Every profile of the export, keyed by its ID; filled when loading has completed.
+    ''' Every profile of the export, keyed by its ID; filled while loading.
     ''' </summary>
     Public Property ProfilerDictionary As New Dictionary(Of String, clsProfile)
     Public Property TitleList As TitleID() = {}
