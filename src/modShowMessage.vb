@@ -65,7 +65,7 @@ Module modShowMessage
             ' returned.
             If dlg.ShowDialog Then
                 RetVal = dlg.Result
-                If dlg.DonNotShow Then
+                If dlg.DoNotShow Then
                     SetDoNotShow(ID2, RegKey, dlg.Result)
                 End If
             End If

@@ -16,7 +16,7 @@ Public Class winShowMessage
     Private m_Image As MessageBoxImage
     Private m_Message As String
     Public Result As MessageBoxResult
-    Public DonNotShow As Boolean = False
+    Public DoNotShow As Boolean = False
     Public Property AllowNoShow As Boolean
         Get
             Return m_AllowDoNotShow
@@ -100,9 +100,9 @@ Public Class winShowMessage
         ' Tags are assigned in EnableButtons during Loaded, before any button can be clicked, so
         ' every tag holds a MessageBoxResult.
         Result = CType(CInt(btn.Tag), MessageBoxResult)
-        ' DonNotShow stays False unless AllowNoShow was set before loading.
+        ' DoNotShow stays False unless AllowNoShow was set before loading.
         If Me.spNoShow.Visibility = Visibility.Visible Then
-            If Me.chkNoShow.IsChecked Then DonNotShow = True
+            If Me.chkNoShow.IsChecked Then DoNotShow = True
         End If
         ' Every button closes with DialogResult True, including No and Cancel, so callers must
         ' read Result. Closing from the title bar leaves Result at MessageBoxResult.None.
@@ -134,7 +134,7 @@ Public Class winShowMessage
 
     End Sub
 
-    Private Sub winMessage_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub winShowMessage_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         With txtMessage
             .Text = m_Message
             .FontSize = m_FontSize
