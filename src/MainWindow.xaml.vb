@@ -28,7 +28,7 @@ Class MainWindow
             mnuMain.IsEnabled = False
             m_objData = New ProData
             AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-            AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+            AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
             mnuShowProcessing.Header = "Loading the xml file"
             pbarLoad.Value = 0
             pbarLoad.Maximum = 100
@@ -45,7 +45,7 @@ Class MainWindow
       pbarLoad.Value = e.ProgressPercentage
    End Sub
 
-   Private Sub objData_RunWorkedCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+   Private Sub objData_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
       m_Dict = m_objData.ProfilerDictionary
       m_List = m_objData.TitleList
       If e.Error IsNot Nothing Then
