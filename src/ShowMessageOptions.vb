@@ -14,7 +14,7 @@ Public Class ShowMessageOptions
     ''' <summary>
     ''' Defaults here match the defaults in winShowMessage.
     ''' </summary>
-    Public Property Fontsize As Integer
+    Public Property FontSize As Integer
         Get
             Return m_FontSize
         End Get

@@ -20,7 +20,7 @@ Module modShowMessage
     Private Sub SetOptions(WinMess As winShowMessage, Options As ShowMessageOptions)
         If Options IsNot Nothing Then
             WinMess.Owner = Options.Owner
-            WinMess.MyFontSize = Options.Fontsize
+            WinMess.MyFontSize = Options.FontSize
             WinMess.MyFontWeight = Options.FontWeight
             WinMess.MyForeGround = Options.ForeGround
         End If
