@@ -274,7 +274,7 @@ Class MainWindow
          Me.mnuFlag.IsEnabled = True
          Me.mnuAbort.IsEnabled = False
          ' An empty result counts as saved, so closing does not ask about unsaved flags.
-         m_FlagsSaved = If(Me.lbNoContrib.Items.Count = 0, True, False)
+         m_FlagsSaved = (Me.lbNoContrib.Items.Count = 0)
       Catch ex As Exception
          clsError.ShowError(ex)
       Finally
@@ -284,8 +284,7 @@ Class MainWindow
    Public Async Function GetContribNotes(pid As String) As Task(Of String)
       Try
          Dim URL As String = $"{m_cLookupURL}{pid}"
-         Dim Results As String = Await m_client.GetStringAsync(URL)
-         Return Results
+         Return Await m_client.GetStringAsync(URL)
       Catch ex As Exception
          ' A failed lookup has been shown; the check goes on and the profile is not listed.
          clsError.ShowError(ex)

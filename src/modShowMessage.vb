@@ -10,7 +10,7 @@ Module modShowMessage
     Private Function GetDoNotShow(Identity As String, RegKey As RegistryKey) As MessageBoxResult
         ' A missing value reads as None, which means the dialog is shown; the stored DWORD comes
         ' back as an integer and is cast to the result.
-        Return CType(CInt(RegKey.GetValue(Identity, MessageBoxResult.None)), MessageBoxResult)
+        Return CType(RegKey.GetValue(Identity, MessageBoxResult.None), MessageBoxResult)
     End Function
 
     Private Sub SetDoNotShow(Identity As String, RegKey As RegistryKey, MessResult As MessageBoxResult)
@@ -27,10 +27,9 @@ Module modShowMessage
     End Sub
 
     Public Sub RestoreFromNoShow()
-        Dim s = RegKey.GetValueNames
-        For Each v In s
+        For Each ValueName In RegKey.GetValueNames
             ' Removing every value under the key resets all remembered answers.
-            RegKey.DeleteValue(v)
+            RegKey.DeleteValue(ValueName)
         Next
     End Sub
 

@@ -24,7 +24,7 @@ Public Class winJolieSettings
                 clsSettings.UseLocalIP = Me.chkUseLocalIP.IsChecked.Value
                 Me.DialogResult = True
             Else
-                MessageBox.Show($"Error: {String.Join(", ", Messages.ToArray)}")
+                MessageBox.Show($"Error: {String.Join(", ", Messages)}")
             End If
         Catch ex As Exception
             clsError.ShowError(ex)

@@ -99,7 +99,7 @@ Public Class winShowMessage
         Dim btn As Button = DirectCast(sender, Button)
         ' Tags are assigned in EnableButtons during Loaded, before any button can be clicked, so
         ' every tag holds a MessageBoxResult.
-        Result = CType(CInt(btn.Tag), MessageBoxResult)
+        Result = CType(btn.Tag, MessageBoxResult)
         ' DoNotShow stays False unless AllowNoShow was set before loading.
         If Me.spNoShow.Visibility = Visibility.Visible Then
             If Me.chkNoShow.IsChecked Then DoNotShow = True
