@@ -66,24 +66,24 @@ Class MainWindow
    End Sub
 
    Private Function GetEstimated(Current As Integer, Total As Integer) As String
-      Dim Timer As TimeSpan
-      Dim Temp As String
-      Temp = String.Empty
+      Dim Elapsed As TimeSpan
+      Dim Estimate As String
+      Estimate = String.Empty
       Try
          ' No estimate is shown until more than 10 profiles have been checked; until then an empty
          ' string is returned.
          If Current > 10 Then
-            Timer = Now - m_Started
+            Elapsed = Now - m_Started
             ' The remaining time is the average seconds per profile times the profiles left. For
             ' example, 30 s after 20 of 220 profiles gives 1.5 s × 200 = 300 s, shown as 00:05:00.
-            Dim LeftBy As New TimeSpan(0, 0, 0, CInt((Timer.TotalSeconds / Current) * (Total - Current)))
-            Dim DoneAt As DateTime = Now + LeftBy
-            Temp = $"Estimated time remaining {LeftBy} (Done by {DoneAt.ToLongTimeString()})."
+            Dim TimeLeft As New TimeSpan(0, 0, 0, CInt((Elapsed.TotalSeconds / Current) * (Total - Current)))
+            Dim DoneAt As DateTime = Now + TimeLeft
+            Estimate = $"Estimated time remaining {TimeLeft} (Done by {DoneAt.ToLongTimeString()})."
          End If
       Catch ex As Exception
          clsError.ShowError(ex)
       End Try
-      Return Temp
+      Return Estimate
    End Function
 
    Private Sub lbNoContrib_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles lbNoContrib.MouseDoubleClick
@@ -159,7 +159,7 @@ Class MainWindow
             SB.AppendLine(CType(LBI.Tag, String))
          Next
          Dim Settings = Registry.CurrentUser.OpenSubKey("Software\Invelos Software\DVD Profiler")
-         Dim Temp = Settings?.GetValue("PathFlagSets")
+         Dim FlagSetFolder = Settings?.GetValue("PathFlagSets")
          Settings?.Close()
 
          Dim SFD As New SaveFileDialog
@@ -168,7 +168,7 @@ Class MainWindow
          SFD.Filter = "Flag sets (*.lst)|*.lst"
          ' The dialog opens in the flag-set folder stored in DVD Profiler's registry settings, when
          ' DVD Profiler has stored one.
-         SFD.InitialDirectory = CType(Temp, String)
+         SFD.InitialDirectory = CType(FlagSetFolder, String)
          SFD.Title = "Save flag set"
          If SFD.ShowDialog = True Then
             IO.File.WriteAllText(SFD.FileName, SB.ToString)

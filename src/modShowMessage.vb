@@ -41,8 +41,8 @@ Module modShowMessage
 
         ' The key joins ID and the calling member's name, so ID "Save" from method "Close" is
         ' stored as "Save_Close", and the same ID used by two methods is remembered separately.
-        Dim ID2 = $"{ID}_{Caller}"
-        Dim DoNotShow As MessageBoxResult = GetDoNotShow(ID2, RegKey)
+        Dim ValueName = $"{ID}_{Caller}"
+        Dim DoNotShow As MessageBoxResult = GetDoNotShow(ValueName, RegKey)
 
         If DoNotShow = MessageBoxResult.None Then
 
@@ -65,7 +65,7 @@ Module modShowMessage
             If dlg.ShowDialog Then
                 RetVal = dlg.Result
                 If dlg.DoNotShow Then
-                    SetDoNotShow(ID2, RegKey, dlg.Result)
+                    SetDoNotShow(ValueName, RegKey, dlg.Result)
                 End If
             End If
         Else
